@@ -1,0 +1,103 @@
+Imports System.IO
+Public Class frmMain
+    ''' <summary>
+    ''' Runs the whole export without user input: query, bind, write the file, then close the form.
+    ''' Any failure sets errorflg and is logged.
+    ''' </summary>
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim dt As New DataTable
+        Try
+            Dim lCol, lRow As Integer
+            errorflg = False
+            conobj = New classConnection(dbname)
+            dt = conobj.GetDataTable(OrgQryStr, Nothing)
+            lCol = dt.Columns.Count
+            lRow = dt.Rows.Count
+            If dt Is Nothing Then Throw New Exception("specified Sql qry is wrong")
+            ' Binding must come before export, because both ExportExcel and ExportCSV read the
+            ' cell values from UGrid, not from dt.
+            UGrid.DataSource = dt
+
+            ' LCase makes the match case-insensitive, so "Excel" and "CSV" also select an export.
+            Select Case LCase(ExportType)
+                Case "excel"
+                    ExportExcel()
+                Case "csv"
+                    ExportCSV(dt, lRow, lCol)
+                Case "pdf"
+
+            End Select
+
+            Me.Dispose()
+
+        Catch ex As Exception
+            errorflg = True
+            WriteLog(ex.Message, True, "frmMain", "frmMain_Load")
+        Finally
+            Me.Dispose()
+        End Try
+    End Sub
+
+    Public Sub ExportExcel()
+        Try
+            UGridExcelExporter.Export(UGrid, ExcelfileName)
+        Catch ex As Exception
+            errorflg = True
+            ' This substring matches the framework's locked-file message, so an open workbook gets
+            ' a readable log entry.
+            If InStr(ex.Message, "because it is being used by another proces") Then
+                WriteLog("Specified excel is open. Please verify the same", True, "frmMain", "ExportExcel")
+            Else
+                WriteLog(ex.Message, True, "frmMain", "ExportExcel")
+
+            End If
+
+        End Try
+    End Sub
+
+    Public Sub ExportCSV(ByVal dt As DataTable, ByVal grow As Integer, ByVal gcol As Integer)
+        Dim lineText As String
+        Try
+            ' False overwrites any existing file of that name.
+            Dim fileobj As New StreamWriter(ExcelfileName, False)
+            lineText = ""
+            For lcol As Integer = 0 To gcol - 1
+                lineText = lineText & dt.Columns.Item(lcol).Caption.ToString & delimiter
+            Next
+            ' Drops the trailing delimiter. With delimiter "," the line "A,B," becomes "A,B".
+            lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
+            fileobj.WriteLine(lineText)
+            For lrow As Integer = 0 To grow - 1
+                lineText = ""
+
+                For lcol As Integer = 0 To gcol - 1
+                    lineText = lineText & UGrid.Rows(lrow).Cells(lcol).Value.ToString & delimiter
+                Next
+                lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
+                fileobj.WriteLine(lineText)
+            Next
+            fileobj.Close()
+        Catch ex As Exception
+            errorflg = True
+            WriteLog(ex.Message, True, "frmMain", "ExportCSV")
+        End Try
+    End Sub
+
+    Private Sub UGridExcelExporter_BeginExport(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.ExcelExport.BeginExportEventArgs) Handles UGridExcelExporter.BeginExport
+        ' BeginExport fires before any rows are written, so renaming the first sheet here gives
+        ' the workbook the configured sheet name.
+        e.CurrentWorksheet.Workbook.Worksheets(0).Name = ExcelSheetName 'naming excelsheet
+    End Sub
+
+    Private Sub UGrid_InitializeLayout(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs) Handles UGrid.InitializeLayout
+        ' InitializeLayout fires when DataSource is set. These settings override the designer's
+        ' Left header alignment.
+        UGrid.DisplayLayout.Override.HeaderAppearance.TextHAlign = Infragistics.Win.HAlign.Center 'Centers the alignment horizontally
+        UGrid.DisplayLayout.Override.HeaderAppearance.BackColor = Color.SkyBlue
+        With UGrid.DisplayLayout.Appearance.FontData
+            .SizeInPoints = 10 ''...font size 10
+            .Name = "MS Sans Serif" ''...MS Sans Serif font
+        End With
+    End Sub
+
+End Class
