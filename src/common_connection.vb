@@ -135,7 +135,7 @@ Module common_connection
     Private Function readIniValue(ByVal iniPath As String, ByVal section As String, ByVal key As String) As String
 
         Dim intCharCount As Integer
-        Dim stBuff As New StringBuilder
+        Dim stBuff As New StringBuilder(255)
         stBuff.Append(Space(255))
         intCharCount = stBuff.Capacity
         If key.ToUpper = "PASSWORD" Then
