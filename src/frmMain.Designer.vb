@@ -37,6 +37,7 @@ Partial Class frmMain
         Dim Appearance3 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance()
         Me.UGrid = New Infragistics.Win.UltraWinGrid.UltraGrid()
         Me.UGridExcelExporter = New Infragistics.Win.UltraWinGrid.ExcelExport.UltraGridExcelExporter(Me.components)
+        Me.UGridDocumentExporter = New Infragistics.Win.UltraWinGrid.DocumentExport.UltraGridDocumentExporter(Me.components)
         CType(Me.UGrid, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -117,5 +118,6 @@ Partial Class frmMain
     End Sub
     Friend WithEvents UGrid As Infragistics.Win.UltraWinGrid.UltraGrid
     Friend WithEvents UGridExcelExporter As Infragistics.Win.UltraWinGrid.ExcelExport.UltraGridExcelExporter
+    Friend WithEvents UGridDocumentExporter As Infragistics.Win.UltraWinGrid.DocumentExport.UltraGridDocumentExporter
 
 End Class

@@ -11,9 +11,9 @@ Public Class frmMain
             errorflg = False
             conobj = New classConnection(dbname)
             dt = conobj.GetDataTable(OrgQryStr, Nothing)
+            If dt Is Nothing Then Throw New Exception("specified Sql qry is wrong")
             lCol = dt.Columns.Count
             lRow = dt.Rows.Count
-            If dt Is Nothing Then Throw New Exception("specified Sql qry is wrong")
             ' Binding must come before export, because both ExportExcel and ExportCSV read the
             ' cell values from UGrid, not from dt.
             UGrid.DataSource = dt
@@ -25,16 +25,16 @@ Public Class frmMain
                 Case "csv"
                     ExportCSV(dt, lRow, lCol)
                 Case "pdf"
-
+                    ExportPDF()
             End Select
 
-            Me.Dispose()
+            Me.Close()
 
         Catch ex As Exception
             errorflg = True
             WriteLog(ex.Message, True, "frmMain", "frmMain_Load")
         Finally
-            Me.Dispose()
+            Me.Close()
         End Try
     End Sub
 
@@ -52,6 +52,15 @@ Public Class frmMain
 
             End If
 
+        End Try
+    End Sub
+
+    Public Sub ExportPDF()
+        Try
+            UGridDocumentExporter.Export(UGrid, ExcelfileName, Infragistics.Win.UltraWinGrid.DocumentExport.GridExportFileFormat.PDF)
+        Catch ex As Exception
+            errorflg = True
+            WriteLog(ex.Message, True, "frmMain", "ExportPDF")
         End Try
     End Sub
 
