@@ -3,8 +3,8 @@
 # Mono inside Xvfb, and ends the stand-in by its process id.
 set -eu
 cd "$(dirname "$0")"
-dotnet build tests/Tests.vbproj -nologo -v q
-dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q
+dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
+dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly
 port=${SQLSERVER_STANDIN_PORT:-14330}
 data=$(mktemp -d)
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe "$port" "$data" &

@@ -50,6 +50,8 @@ Public Class AdapterTests
 
     <Fact>
     Public Sub ImportMakesATableOfTheHeaderRowAndReplacesIt()
+        ' A failed statement before must not stop the import: every call clears errflg on success.
+        Adapter("csv").ExportSQLtoExcel("select Name from missing", Output(".csv"), "Stock")
         Assert.True(Adapter().ExportExceltoSQL("imported", Items, "Items"))
         Assert.True(Adapter().ExportExceltoSQL("imported", Items, "Items"))
         Dim table = Query("select * from imported")
