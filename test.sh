@@ -10,6 +10,6 @@ data=$(mktemp -d)
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe "$port" "$data" &
 server=$!
 trap 'kill $server; rm -rf "$data"' EXIT
-until (echo > "/dev/tcp/127.0.0.1/$port") 2>/dev/null; do sleep 0.2; done
+until (echo > "/dev/tcp/127.0.0.1/$port") 2>/dev/null; do kill -0 $server; sleep 0.2; done
 runner=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 SQLSERVER_STANDIN_PORT=$port xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow
