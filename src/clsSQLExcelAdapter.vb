@@ -154,12 +154,12 @@ Public Class clsSQLExcelAdapter
                 cellno = maxx
             Next
             'crate table
-            conobj.ExecuteQry(" IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[" & tablename & "]') AND type in (N'U')) DROP TABLE [dbo].[" & tablename & "]", True, Nothing, 30)
+            conobj.ExecuteQry(" IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[" & Replace(Replace(tablename, "]", "]]"), "'", "''") & "]') AND type in (N'U')) DROP TABLE [dbo].[" & Replace(tablename, "]", "]]") & "]", True, Nothing, 30)
             If errflg Then
                 Throw New Exception(errdesc)
             End If
-            keys = "Create table " & tablename & " ( "
-            If cellno Then
+            keys = "Create table [" & Replace(tablename, "]", "]]") & "] ( "
+            If cellno >= 0 Then
                 For y = 0 To cellno
                     If Wrksht.Rows(0).Cells(y).Value Is Nothing Then
                         ycell = "Empty_col_" & y
@@ -178,7 +178,7 @@ Public Class clsSQLExcelAdapter
             For x = 1 To maxy
                 Dim chkstr As String
                 Dim xDate As Object
-                chkstr = " insert into " & tablename & " values (  "
+                chkstr = " insert into [" & Replace(tablename, "]", "]]") & "] values (  "
                 For y = 0 To cellno
                     If Wrksht.Rows(x).Cells(y).Value Is Nothing Then
                         chkstr = chkstr & "NULL,"

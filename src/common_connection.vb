@@ -60,7 +60,7 @@ Module common_connection
             If Trim(UCase(env)) = "VB.NET" Then
                 rString = "User ID=" & sql_username & "; Password=" & sql_password & ";Initial Catalog=" & DB_name & ";Data Source=" & sql_datasource_name & ""
             ElseIf Trim(UCase(env)) = "VB" Then
-                If sql_type = "localdb" Then
+                If LCase(sql_type) = "localdb" Then
                     rString = "Provider=SQLNCLI11;Data Source=(localdb)\mygft;Integrated Security=SSPI;Initial Catalog=" & DB_name
                 Else
                     rString = "Provider=sqloledb.1;Persist Security Info=true; User id=" & sql_username & ";password=" & sql_password & ";Initial Catalog=" & DB_name & ";data source=" & sql_datasource_name & ""
@@ -77,7 +77,7 @@ Module common_connection
     End Function
 
     Public Function initializeConnectionObject(Optional ByVal pname As String = "") As Boolean
-        Dim subkey As RegistryKey
+        Dim subkey As RegistryKey = Nothing
         If pname = "" Then
             'for test
             iniPath = My.Application.Info.DirectoryPath & "\localdata.ini"
@@ -105,6 +105,7 @@ Module common_connection
                     iniPath = subkey.GetValue("DEPATH") & "\localdata.ini"
                 End If
             End If
+            If subkey IsNot Nothing Then subkey.Close()
         End If
 
         If File.Exists(iniPath) Then

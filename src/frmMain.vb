@@ -68,29 +68,38 @@ Public Class frmMain
         Dim lineText As String
         Try
             ' False overwrites any existing file of that name.
-            Dim fileobj As New StreamWriter(ExcelfileName, False)
-            lineText = ""
-            For lcol As Integer = 0 To gcol - 1
-                lineText = lineText & dt.Columns.Item(lcol).Caption.ToString & delimiter
-            Next
-            ' Drops the trailing delimiter. With delimiter "," the line "A,B," becomes "A,B".
-            lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
-            fileobj.WriteLine(lineText)
-            For lrow As Integer = 0 To grow - 1
+            Using fileobj As New StreamWriter(ExcelfileName, False)
                 lineText = ""
-
                 For lcol As Integer = 0 To gcol - 1
-                    lineText = lineText & UGrid.Rows(lrow).Cells(lcol).Value.ToString & delimiter
+                    lineText = lineText & CsvValue(dt.Columns.Item(lcol).Caption.ToString) & delimiter
                 Next
+                ' Drops the trailing delimiter. With delimiter "," the line "A,B," becomes "A,B".
                 lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
                 fileobj.WriteLine(lineText)
-            Next
-            fileobj.Close()
+                For lrow As Integer = 0 To grow - 1
+                    lineText = ""
+
+                    For lcol As Integer = 0 To gcol - 1
+                        lineText = lineText & CsvValue(UGrid.Rows(lrow).Cells(lcol).Value.ToString) & delimiter
+                    Next
+                    lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
+                    fileobj.WriteLine(lineText)
+                Next
+            End Using
         Catch ex As Exception
             errorflg = True
             WriteLog(ex.Message, True, "frmMain", "ExportCSV")
         End Try
     End Sub
+
+    ' A value that holds the delimiter, a double quote or a line break is put in double quotes, its own
+    ' double quotes doubled, so that it stays one value of its row.
+    Private Function CsvValue(ByVal value As String) As String
+        If (delimiter <> "" AndAlso value.Contains(delimiter)) OrElse value.IndexOfAny({""""c, ChrW(13), ChrW(10)}) >= 0 Then
+            Return """" & Replace(value, """", """""") & """"
+        End If
+        Return value
+    End Function
 
     Private Sub UGridExcelExporter_BeginExport(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.ExcelExport.BeginExportEventArgs) Handles UGridExcelExporter.BeginExport
         ' BeginExport fires before any rows are written, so renaming the first sheet here gives

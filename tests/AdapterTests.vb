@@ -60,6 +60,18 @@ Public Class AdapterTests
         Assert.Equal({"Pen", "3"}, {table.Rows(0)(0), table.Rows(0)(1)})
         Assert.Equal(New Date(2026, 1, 5), CDate(table.Rows(0)("Sold")))
         Assert.Equal({"Ink`s", "2.5", DBNull.Value, 2L}, table.Rows(1).ItemArray)
+        ' The table name is one identifier, even with a space in it.
+        Assert.True(Adapter().ExportExceltoSQL("stock items", Items, "Items"))
+        Assert.Equal(2, Query("select * from [stock items]").Rows.Count)
+        ' A sheet with one column only makes a table of that column.
+        Dim names = Output(".xlsx")
+        Using book As New XLWorkbook
+            book.AddWorksheet("Names").Cell("A1").Value = "Name"
+            book.Worksheet("Names").Cell("A2").Value = "Pen"
+            book.SaveAs(names)
+        End Using
+        Assert.True(Adapter().ExportExceltoSQL("names", names, "Names"))
+        Assert.Equal({"Pen", 1L}, Query("select * from names").Rows(0).ItemArray)
     End Sub
 
     <Fact>
