@@ -142,6 +142,7 @@ Public Class clsSQLExcelAdapter
             Dim minx, maxx, cellno, miny, maxy As Integer
             Dim ycell As String
             Dim keys As String
+            Dim sqltable As String = "[" & Replace(tablename, "]", "]]") & "]"
             For Each Row As WorksheetRow In Wrksht.Rows
                 For Each Cell As WorksheetCell In Row.Cells
                     If IsDBNull(Cell.Value) = False And Not (Cell.Value Is Nothing) Then
@@ -154,11 +155,11 @@ Public Class clsSQLExcelAdapter
                 cellno = maxx
             Next
             'crate table
-            conobj.ExecuteQry(" IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[" & Replace(Replace(tablename, "]", "]]"), "'", "''") & "]') AND type in (N'U')) DROP TABLE [dbo].[" & Replace(tablename, "]", "]]") & "]", True, Nothing, 30)
+            conobj.ExecuteQry(" IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo]." & Replace(sqltable, "'", "''") & "') AND type in (N'U')) DROP TABLE [dbo]." & sqltable, True, Nothing, 30)
             If errflg Then
                 Throw New Exception(errdesc)
             End If
-            keys = "Create table [" & Replace(tablename, "]", "]]") & "] ( "
+            keys = "Create table " & sqltable & " ( "
             If cellno >= 0 Then
                 For y = 0 To cellno
                     If Wrksht.Rows(0).Cells(y).Value Is Nothing Then
@@ -178,7 +179,7 @@ Public Class clsSQLExcelAdapter
             For x = 1 To maxy
                 Dim chkstr As String
                 Dim xDate As Object
-                chkstr = " insert into [" & Replace(tablename, "]", "]]") & "] values (  "
+                chkstr = " insert into " & sqltable & " values (  "
                 For y = 0 To cellno
                     If Wrksht.Rows(x).Cells(y).Value Is Nothing Then
                         chkstr = chkstr & "NULL,"
