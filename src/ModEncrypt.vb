@@ -51,12 +51,12 @@ Module ModEncrypt
 
     Public Sub WriteErrorLog(ByVal Msg As String, Optional ByVal isError As Boolean = False, Optional ByVal Formname As String = "", Optional ByVal methodname As String = "", Optional ByVal stoprun As Boolean = False)
         Try
-            Dim Exepath As String
-            Exepath = Assembly.GetExecutingAssembly.GetName.Name
-            Dim LogPath As String = Application.StartupPath & "\logs\" & Exepath & "_log.txt"
-            Dim LogSw As System.IO.FileInfo = New System.IO.FileInfo(LogPath)
-            LogSw.Directory.Create()
-            LogSw = Nothing
+            Dim appName As String
+            appName = Assembly.GetExecutingAssembly.GetName.Name
+            Dim LogPath As String = Application.StartupPath & "\logs\" & appName & "_log.txt"
+            Dim logFile As System.IO.FileInfo = New System.IO.FileInfo(LogPath)
+            logFile.Directory.Create()
+            logFile = Nothing
             Using objWriter As New System.IO.StreamWriter(System.IO.File.Open(LogPath, IO.FileMode.Append, IO.FileAccess.Write))
                 Dim sbstring As New System.Text.StringBuilder
                 sbstring.AppendLine("Date : " & My.Computer.Clock.LocalTime.ToString)
@@ -69,8 +69,8 @@ Module ModEncrypt
             If isError Then
                 If IO.File.Exists(Application.StartupPath & "\showAlert.exe") Then
                     Msg = """" & Replace(Msg, """", "'") & """"
-                    Exepath = """" & Exepath & """"
-                    Shell(Application.StartupPath & "\showAlert.exe " & Msg & " " & Exepath & " 1 1")
+                    appName = """" & appName & """"
+                    Shell(Application.StartupPath & "\showAlert.exe " & Msg & " " & appName & " 1 1")
                 End If
             End If
             Return

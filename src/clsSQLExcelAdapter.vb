@@ -79,10 +79,10 @@ Public Class clsSQLExcelAdapter
             If ExcelSheetName = "" Then
                 Throw New Exception("Excel SheetName is empty. use function Argumant is blank")
             End If
-            Dim con As New frmMain
-            con.ShowDialog()
-            con.Dispose()
-            con = Nothing
+            Dim frm As New frmMain
+            frm.ShowDialog()
+            frm.Dispose()
+            frm = Nothing
 
             If errorflg = True Then
                 Return False
@@ -141,7 +141,7 @@ Public Class clsSQLExcelAdapter
             Dim x As Integer
             Dim minx, maxx, cellno, miny, maxy As Integer
             Dim ycell As String
-            Dim keys As String
+            Dim createQry As String
             Dim sqltable As String = "[" & Replace(tablename, "]", "]]") & "]"
             For Each Row As WorksheetRow In Wrksht.Rows
                 For Each Cell As WorksheetCell In Row.Cells
@@ -159,7 +159,7 @@ Public Class clsSQLExcelAdapter
             If errflg Then
                 Throw New Exception(errdesc)
             End If
-            keys = "Create table " & sqltable & " ( "
+            createQry = "Create table " & sqltable & " ( "
             If cellno >= 0 Then
                 For y = 0 To cellno
                     If Wrksht.Rows(0).Cells(y).Value Is Nothing Then
@@ -167,39 +167,39 @@ Public Class clsSQLExcelAdapter
                     Else
                         ycell = Wrksht.Rows(0).Cells(y).Value
                     End If
-                    keys = keys & " [" & Replace(ycell, "]", "]]") & "]  varchar(8000),"
+                    createQry = createQry & " [" & Replace(ycell, "]", "]]") & "]  varchar(8000),"
                 Next
             End If
-            keys = Mid(keys, 1, Len(keys) - 1)
-            conobj.ExecuteQry(keys & ",tmp_rowid int)", True, Nothing, 30)
+            createQry = Mid(createQry, 1, Len(createQry) - 1)
+            conobj.ExecuteQry(createQry & ",tmp_rowid int)", True, Nothing, 30)
             If errflg Then
                 Throw New Exception(errdesc)
             End If
             'create table end
             For x = 1 To maxy
-                Dim chkstr As String
+                Dim insertQry As String
                 Dim xDate As Object
-                chkstr = " insert into " & sqltable & " values (  "
+                insertQry = " insert into " & sqltable & " values (  "
                 For y = 0 To cellno
                     If Wrksht.Rows(x).Cells(y).Value Is Nothing Then
-                        chkstr = chkstr & "NULL,"
+                        insertQry = insertQry & "NULL,"
                     ElseIf InStr(UCase(Wrksht.Rows(x).Cells(y).CellFormat.FormatString), "YY") Then
                         If InStr(Wrksht.Rows(x).Cells(y).Value, "/") <> 0 Or InStr(Wrksht.Rows(x).Cells(y).Value, "-") <> 0 Then
                             xDate = Replace(CStr(Wrksht.Rows(x).Cells(y).Value), "'", "''")
                         Else
                             xDate = DateTime.FromOADate(Wrksht.Rows(x).Cells(y).Value)
                         End If
-                        chkstr = chkstr & "'" & xDate & "',"
+                        insertQry = insertQry & "'" & xDate & "',"
                     Else
                         If InStr(Wrksht.Rows(x).Cells(y).Value.ToString, "&") <> 0 Or InStr(Wrksht.Rows(x).Cells(y).Value.ToString, "'") <> 0 Then
-                            chkstr = chkstr & "'" & Replace(Wrksht.Rows(x).Cells(y).Value.ToString, "'", "`") & "',"
+                            insertQry = insertQry & "'" & Replace(Wrksht.Rows(x).Cells(y).Value.ToString, "'", "`") & "',"
                         Else
-                            chkstr = chkstr & "'" & Wrksht.Rows(x).Cells(y).Value.ToString & "',"
+                            insertQry = insertQry & "'" & Wrksht.Rows(x).Cells(y).Value.ToString & "',"
                         End If
                     End If
                 Next
-                chkstr = chkstr & x
-                conobj.ExecuteQry(chkstr & " )", True, Nothing, 30)
+                insertQry = insertQry & x
+                conobj.ExecuteQry(insertQry & " )", True, Nothing, 30)
                 If errflg Then
                     Throw New Exception(errdesc)
                 End If

@@ -64,22 +64,22 @@ Public Class frmMain
         End Try
     End Sub
 
-    Public Sub ExportCSV(ByVal dt As DataTable, ByVal grow As Integer, ByVal gcol As Integer)
+    Public Sub ExportCSV(ByVal dt As DataTable, ByVal rowCount As Integer, ByVal colCount As Integer)
         Dim lineText As String
         Try
             ' False overwrites any existing file of that name.
             Using fileobj As New StreamWriter(ExcelfileName, False)
                 lineText = ""
-                For lcol As Integer = 0 To gcol - 1
+                For lcol As Integer = 0 To colCount - 1
                     lineText = lineText & CsvValue(dt.Columns.Item(lcol).Caption.ToString) & delimiter
                 Next
                 ' Drops the trailing delimiter. With delimiter "," the line "A,B," becomes "A,B".
                 lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))
                 fileobj.WriteLine(lineText)
-                For lrow As Integer = 0 To grow - 1
+                For lrow As Integer = 0 To rowCount - 1
                     lineText = ""
 
-                    For lcol As Integer = 0 To gcol - 1
+                    For lcol As Integer = 0 To colCount - 1
                         lineText = lineText & CsvValue(UGrid.Rows(lrow).Cells(lcol).Value.ToString) & delimiter
                     Next
                     lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))

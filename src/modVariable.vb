@@ -25,10 +25,10 @@ Module modVariable
 
         Try
             Dim appName As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name
-            Dim ErrorpageName As String = Application.StartupPath + "\logs\" + appName + "_log.txt"
+            Dim LogPath As String = Application.StartupPath + "\logs\" + appName + "_log.txt"
             ' FileMode.Append creates the file if it is absent. The Using block closes the file
             ' before the alert is launched.
-            Using errStreamWtr As New StreamWriter(File.Open(ErrorpageName, FileMode.Append, FileAccess.Write))
+            Using errStreamWtr As New StreamWriter(File.Open(LogPath, FileMode.Append, FileAccess.Write))
 
                 Dim str As New System.Text.StringBuilder
 
