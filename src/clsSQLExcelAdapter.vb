@@ -114,9 +114,7 @@ Public Class clsSQLExcelAdapter
             End If
 
             tempSheetName = SheetName
-            Dim wbook As New Workbook
-            wbook.SetCurrentFormat(WorkbookFormat.Excel2007)
-            wbook = Workbook.Load(ExcelName)
+            Dim wbook As Workbook = Workbook.Load(ExcelName)
 
             If convertExceltoSQL(wbook.Worksheets(SheetName), TempTableName) = False Then
                 Return False

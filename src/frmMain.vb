@@ -5,7 +5,7 @@ Public Class frmMain
     ''' Any failure sets errorflg and is logged.
     ''' </summary>
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Try
             Dim lCol, lRow As Integer
             errorflg = False
@@ -71,7 +71,7 @@ Public Class frmMain
             Using fileobj As New StreamWriter(ExcelfileName, False)
                 lineText = ""
                 For lcol As Integer = 0 To colCount - 1
-                    lineText = lineText & CsvValue(dt.Columns.Item(lcol).Caption.ToString) & delimiter
+                    lineText = lineText & CsvValue(dt.Columns.Item(lcol).Caption) & delimiter
                 Next
                 ' Drops the trailing delimiter. With delimiter "," the line "A,B," becomes "A,B".
                 lineText = Mid(lineText, 1, Len(lineText) - Len(delimiter))

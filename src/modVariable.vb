@@ -11,7 +11,6 @@ Module modVariable
     Public OrgQryStr As String
     Public ExcelfileName As String, ExcelSheetName As String
     Public errorflg As Boolean
-    Private errStreamWtr As StreamWriter
     Public delimiter As String 'in CSV case, this is used
     Public ExportType As String 'to determine excel export type: csv, pdf, excel
 

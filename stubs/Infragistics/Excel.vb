@@ -4,10 +4,6 @@
 Imports ClosedXML.Excel
 
 Namespace Infragistics.Excel
-    Public Enum WorkbookFormat
-        Excel2007
-    End Enum
-
     Public Class Workbook
         Friend ReadOnly Book As XLWorkbook
         Public ReadOnly Property Worksheets As WorksheetCollection
@@ -19,10 +15,6 @@ Namespace Infragistics.Excel
         Private Sub New(ByVal book As XLWorkbook)
             Me.Book = book
             Worksheets = New WorksheetCollection(Me)
-        End Sub
-
-        ' Excel2007 (.xlsx) is the only format, so there is nothing to switch.
-        Public Sub SetCurrentFormat(ByVal format As WorkbookFormat)
         End Sub
 
         Public Shared Function Load(ByVal fileName As String) As Workbook
